@@ -1,6 +1,13 @@
 Module Module1
 
     Const memsize As Integer = 65536
+    Const ECode_Synerr As Short = 0
+    Const ECode_Overflow As Short = 1
+    Const ECode_DivideByZero As Short = 2
+    Const ECode_IndexOutOfRange As Short = 3
+    Const ECode_WrongVal As Short = 4
+    Const ECode_LabelNotFound As Short = 5
+    Const ECode_Undefined As Short = 6
     ''' <summary>
     ''' The bound is an upper index, so the array has memsize + 1 cells, numbered 0 through 65536.
     ''' </summary>
