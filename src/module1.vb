@@ -245,7 +245,7 @@ Module Module1
 
     End Sub
 
-    Function GetValue(ByVal Param As String)
+    Function GetValue(ByVal Param As String) As Double
 
         If Param = "@" Or Param = "#" Or Param = "" Then EEnd(ECode_Synerr)
 
