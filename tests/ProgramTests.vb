@@ -16,6 +16,7 @@ Public Class ProgramTests
         Dim unknown As String = Path.GetTempFileName()
         File.WriteAllText(unknown, Join(Enumerable.Repeat(StrDup(110, "x"c), 5).ToArray(), vbCrLf))
         Assert.Contains("無効なトークン", Execute(unknown))
+        File.Delete(unknown)
         Assert.Contains("その他の内部エラー", Execute(Nothing))
     End Sub
 
