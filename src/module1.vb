@@ -405,9 +405,11 @@ Module Module1
 
                             ' Unread characters stay in negin between INPUT commands. Empty lines
                             ' are read again until something is typed. Example: typing "AB" fills
-                            ' two cells with 65 and 66 over two INPUTs, with only one prompt.
+                            ' two cells with 65 and 66 over two INPUTs, with only one prompt. At
+                            ' the end of input the program stops with the undefined error.
                             Do While negin = "" '入力文字列が空である現状の制約
                                 negin = Console.ReadLine()
+                                If negin Is Nothing Then EEnd(ECode_Undefined)
                             Loop
                             mem(Int(tmp(1).Replace("@", ""))) = Asc(Left(negin, 1)) '先頭の 1 文字の文字コードを格納
                             ' Removes only the character just stored. The line ending is never
@@ -513,11 +515,13 @@ Module Module1
                         ElseIf programs(i).StartsWith("DIVISION") Then
                             Dim tmp() As String
                             tmp = programs(i).Split(",")
+                            If GetValue(tmp(2)) = 0 Then EEnd(ECode_DivideByZero)
                             mem(Int(tmp(3).Replace("@", ""))) = GetValue(tmp(1)) / GetValue(tmp(2))
 
                         ElseIf programs(i).StartsWith("QUOTIENT") Then
                             Dim tmp() As String
                             tmp = programs(i).Split(",")
+                            If GetValue(tmp(2)) = 0 Then EEnd(ECode_DivideByZero)
                             ' Subtracting the remainder first gives division truncated toward
                             ' zero. Example: 7 and 2 give (7 - 1) / 2 = 3, and -7 and 2 give (-7 +
                             ' 1) / 2 = -3.
@@ -526,6 +530,7 @@ Module Module1
                         ElseIf programs(i).StartsWith("SURPLUS") Then
                             Dim tmp() As String
                             tmp = programs(i).Split(",")
+                            If GetValue(tmp(2)) = 0 Then EEnd(ECode_DivideByZero)
                             mem(Int(tmp(3).Replace("@", ""))) = GetValue(tmp(1)) Mod GetValue(tmp(2))
 
                         ElseIf programs(i).StartsWith("TAX") Then
