@@ -572,17 +572,17 @@ Module Module1
     Sub EEnd(ByVal ecode As Short)
 
         Select Case ecode
-            Case 0
+            Case ECode_Synerr
                 Console.WriteLine("プログラムロードの際にエラーを検出しました (´･ω･`) ｼｮﾎﾞｰﾝ" & ChrW(13) & ChrW(10) & "Enterで終了")
-            Case 1
+            Case ECode_Overflow
                 Console.WriteLine("計算過程でオーバーフローを検出しました (´･ω･`) ｼｮﾎﾞｰﾝ" & ChrW(13) & ChrW(10) & "Enterで終了")
-            Case 2
+            Case ECode_DivideByZero
                 Console.WriteLine("計算過程でゼロ除算を検出しました (´･ω･`) ｼｮﾎﾞｰﾝ" & ChrW(13) & ChrW(10) & "Enterで終了")
-            Case 3
+            Case ECode_IndexOutOfRange
                 Console.WriteLine("参照先が無効です (´･ω･`) ｼｮﾎﾞｰﾝ" & ChrW(13) & ChrW(10) & "Enterで終了")
-            Case 4
+            Case ECode_WrongVal
                 Console.WriteLine("実数以外の値の出現を検出しました (´･ω･`) ｼｮﾎﾞｰﾝ" & ChrW(13) & ChrW(10) & "Enterで終了")
-            Case 5
+            Case ECode_LabelNotFound
                 Console.WriteLine("ジャンプ先のラベルが見つかりませんでした (´･ω･`) ｼｮﾎﾞｰﾝ" & ChrW(13) & ChrW(10) & "Enterで終了")
             Case Else
                 Console.WriteLine("その他の内部エラーを検出しました (´･ω･`) ｼｮﾎﾞｰﾝ" & ChrW(13) & ChrW(10) & "Enterで終了")
