@@ -276,7 +276,7 @@ Module Module1
             init()
             internalroad(Module2.source)
             Run()
-            Console.WriteLine(ChrW(13) & ChrW(10) & "全ての実行を完了しました (`･ω･´)ｼｬｷｰﾝ" & ChrW(13) & ChrW(10) & "Enterで終了")
+            Console.WriteLine(vbCrLf & "全ての実行を完了しました (`･ω･´)ｼｬｷｰﾝ" & vbCrLf & "Enterで終了")
             Console.ReadLine()
         Catch ex As Exception
             EEnd(ECode_Undefined)
@@ -313,7 +313,7 @@ Module Module1
                         HEL()
 
                     Case "WRITEENTER" ' \r + \n
-                        Console.Write(ChrW(13) & ChrW(10))
+                        Console.Write(vbCrLf)
 
                     Case "LOOP"
                         ' Walks backward to the DOUNTILEQUAL that opens this LOOP. fChk counts the
@@ -573,19 +573,19 @@ Module Module1
 
         Select Case ecode
             Case ECode_Synerr
-                Console.WriteLine("プログラムロードの際にエラーを検出しました (´･ω･`) ｼｮﾎﾞｰﾝ" & ChrW(13) & ChrW(10) & "Enterで終了")
+                Console.WriteLine("プログラムロードの際にエラーを検出しました (´･ω･`) ｼｮﾎﾞｰﾝ" & vbCrLf & "Enterで終了")
             Case ECode_Overflow
-                Console.WriteLine("計算過程でオーバーフローを検出しました (´･ω･`) ｼｮﾎﾞｰﾝ" & ChrW(13) & ChrW(10) & "Enterで終了")
+                Console.WriteLine("計算過程でオーバーフローを検出しました (´･ω･`) ｼｮﾎﾞｰﾝ" & vbCrLf & "Enterで終了")
             Case ECode_DivideByZero
-                Console.WriteLine("計算過程でゼロ除算を検出しました (´･ω･`) ｼｮﾎﾞｰﾝ" & ChrW(13) & ChrW(10) & "Enterで終了")
+                Console.WriteLine("計算過程でゼロ除算を検出しました (´･ω･`) ｼｮﾎﾞｰﾝ" & vbCrLf & "Enterで終了")
             Case ECode_IndexOutOfRange
-                Console.WriteLine("参照先が無効です (´･ω･`) ｼｮﾎﾞｰﾝ" & ChrW(13) & ChrW(10) & "Enterで終了")
+                Console.WriteLine("参照先が無効です (´･ω･`) ｼｮﾎﾞｰﾝ" & vbCrLf & "Enterで終了")
             Case ECode_WrongVal
-                Console.WriteLine("実数以外の値の出現を検出しました (´･ω･`) ｼｮﾎﾞｰﾝ" & ChrW(13) & ChrW(10) & "Enterで終了")
+                Console.WriteLine("実数以外の値の出現を検出しました (´･ω･`) ｼｮﾎﾞｰﾝ" & vbCrLf & "Enterで終了")
             Case ECode_LabelNotFound
-                Console.WriteLine("ジャンプ先のラベルが見つかりませんでした (´･ω･`) ｼｮﾎﾞｰﾝ" & ChrW(13) & ChrW(10) & "Enterで終了")
+                Console.WriteLine("ジャンプ先のラベルが見つかりませんでした (´･ω･`) ｼｮﾎﾞｰﾝ" & vbCrLf & "Enterで終了")
             Case Else
-                Console.WriteLine("その他の内部エラーを検出しました (´･ω･`) ｼｮﾎﾞｰﾝ" & ChrW(13) & ChrW(10) & "Enterで終了")
+                Console.WriteLine("その他の内部エラーを検出しました (´･ω･`) ｼｮﾎﾞｰﾝ" & vbCrLf & "Enterで終了")
         End Select
         Console.ReadLine()
         End
@@ -596,13 +596,13 @@ Module Module1
     End Sub
 
     Sub NEGU()
-        ' ChrW(&H8) is a backspace, so the last printed character is overwritten in place.
-        Console.Write(ChrW(&H8))
+        ' vbBack is a backspace, so the last printed character is overwritten in place.
+        Console.Write(vbBack)
         Console.Write("y")
     End Sub
 
     Sub NEGD()
-        Console.Write(ChrW(&H8))
+        Console.Write(vbBack)
         Console.Write("_")
     End Sub
 
