@@ -17,16 +17,11 @@ Partial Module Module2
             End
         End If
         txt = My.Computer.FileSystem.ReadAllText(fn)
-        Dim te As Integer
         Dim mensuu As Integer
         Dim lc() As String
         ' Lines split only on CRLF, so a file with bare LF endings becomes one long line.
         Dim sprtline() As String = Split(txt, vbCrLf)
         Dim temp As String
-        Dim omojilen As Integer = 0
-        For len As Integer = 0 To sprtline.Length - 1
-            omojilen += sprtline(len).Length
-        Next
         ' The glyph count comes from the first line alone, and CInt rounds. For example, 330
         ' columns gives 3, and 385 columns (3.5) also rounds to 4.
         mensuu = CInt(sprtline(0).Length / 110)
@@ -36,14 +31,12 @@ Partial Module Module2
         Next
         ' ReDim lc(mensuu) gave mensuu+1 slots, so this trims lc back to exactly mensuu blocks.
         ReDim Preserve lc(lc.Length - 2)
-        te = 0
         For Each temp In sprtline
             For vari As Integer = 0 To lc.Length - 1
                 ' Block k gathers columns k*110+1 to k*110+110 of every line, joined with no
                 ' separator. A short line adds nothing to that block, because Mid past the end
                 ' returns "".
                 lc(vari) += Mid(temp, 1 + (vari * 110), 110)
-                te += 1
             Next
         Next
 
